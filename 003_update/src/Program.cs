@@ -78,7 +78,7 @@ static class Program
                         string filename = Path.GetFileName(rarfilename);
                         rarfilename = "update\\" + filename;
                         unRAR(Application.StartupPath, rarfilename, unRarPath);
-                        File.Delete(rarfilename);
+                        File.Delete(rars[0]);
                     }
                 }
             }
