@@ -2,7 +2,7 @@
 ''' Sends command frames and collects replies through one UDP client. A background thread checks
 ''' incoming frames and queues them as hex strings.
 ''' </summary>
-<System.Runtime.InteropServices.ComVisible(False)> Friend Class WGUDPComm
+<System.Runtime.InteropServices.ComVisible(False)> Public Class WGUDPComm
     Private udpListenServer As New Net.Sockets.UdpClient
     Public bUDPListenStop As Boolean = False
     Private UDPListenThread As Threading.Thread
@@ -23,7 +23,7 @@
             Try
                 Dim i As Integer, ccc As Long
                 Dim ipep As New Net.IPEndPoint(Net.IPAddress.Any, 0)
-                Dim broadcastEP As New Net.IPEndPoint(Net.IPAddress.Broadcast, 60000)
+                Dim broadcastEP As New Net.IPEndPoint(broadcastAddress(), 60000)
 
                 ' Sending from the unbound client gives it a local port, so Receive can run.
                 ' Replies to udp_get arrive here because it sends through the same client.
@@ -119,7 +119,7 @@
                 Dim ipHostEntry As Net.IPHostEntry
                 If ipAddr = "" OrElse ipAddr = "255.255.255.255" Then
                     ' Broadcast always goes to port 60000, whatever ipPort is.
-                    ipep = New Net.IPEndPoint(Net.IPAddress.Broadcast, 60000)
+                    ipep = New Net.IPEndPoint(broadcastAddress(), 60000)
                 Else
                     Dim isFIP As Boolean = True
                     ' Only a string of digits and dots is parsed as an address. Anything else is
@@ -295,7 +295,7 @@ End Class
                 Dim i As Integer, ccc As Long
 
                 Dim ipep As New Net.IPEndPoint(Net.IPAddress.Parse("127.0.0.1"), UDPListenPort)
-                Dim broadcastEP As New Net.IPEndPoint(Net.IPAddress.Broadcast, 60000)
+                Dim broadcastEP As New Net.IPEndPoint(broadcastAddress(), 60000)
 
                 ' Binding to UDPListenPort here means the broadcast below is also sent from that
                 ' port.

@@ -14,6 +14,16 @@ Module mdlGlobalComm
     Public Const COMM_UDP_PORT As Int64 = 60000
 
     ''' <summary>
+    ''' Where broadcasts go: the address under key broadcastIP in iCCardCust.config, else
+    ''' 255.255.255.255.
+    ''' </summary>
+    Public Function broadcastAddress() As Net.IPAddress
+        Dim ipAddr As String = WComm_Tools.GetKeyVal("broadcastIP")
+        If ipAddr = "" Then Return Net.IPAddress.Broadcast
+        Return Net.IPAddress.Parse(ipAddr)
+    End Function
+
+    ''' <summary>
     ''' Byte forms of COMM_STARTFLAG and COMM_ENDFLAG; keep both pairs in step.
     ''' </summary>
     Public Const conFrameStart As Byte = &H7E   '帧起始
