@@ -1,14 +1,14 @@
 ' Stand-in for a door controller, which can't be had here: on 127.0.0.1, at the controllers' port
-' 60000 unless told another, it answers each valid command frame with a frame built from it, and
-' it pushes frames to a watch port.
+' 60000, it answers each valid command frame with a frame built from it, and it pushes frames to a
+' watch port.
 Imports System.Net
 Imports System.Net.Sockets
 
 Public Class DoorController
     Private ReadOnly udp As UdpClient
 
-    Public Sub New(Optional ByVal ipPort As Integer = 60000)
-        udp = New UdpClient(New IPEndPoint(IPAddress.Loopback, ipPort))
+    Public Sub New()
+        udp = New UdpClient(New IPEndPoint(IPAddress.Loopback, 60000))
         Dim listener As New Threading.Thread(AddressOf Answer)
         listener.IsBackground = True
         listener.Start()
