@@ -59,8 +59,10 @@ static class Program
                 {
                     string filename = Path.GetFileName(rarfilename);
                     string rarname = "update\\" + filename;
-                    unRAR(Application.StartupPath, rarname, unRarPath);
-                    File.Delete(rarfilename);
+                    if (unRAR(Application.StartupPath, rarname, unRarPath))
+                    {
+                        File.Delete(rarfilename);
+                    }
                 }
             }
             else
@@ -77,13 +79,15 @@ static class Program
                     {
                         string filename = Path.GetFileName(rarfilename);
                         rarfilename = "update\\" + filename;
-                        unRAR(Application.StartupPath, rarfilename, unRarPath);
-                        File.Delete(rars[0]);
+                        if (unRAR(Application.StartupPath, rarfilename, unRarPath))
+                        {
+                            File.Delete(rars[0]);
+                        }
                     }
                 }
             }
           
-            // Runs whether or not extraction succeeded, since unRAR's result is not checked.
+            // Runs whether or not extraction succeeded; a package that failed stays for the next run.
             Process.Start(Application.StartupPath + "\\qiuguan.exe");
         }
         catch(Exception e)
@@ -112,10 +116,11 @@ static class Program
             process.StartInfo = command;
             if (process.Start())//启动rar.exe执行解压程序  
             {
-                // True only means rar exited; its exit code is never read.
+                // True only when rar exits with 0.
                 process.WaitForExit();//等待解压完毕
+                bool extracted = process.ExitCode == 0;
                 process.Close();
-                return true;
+                return extracted;
             }
             else
             {

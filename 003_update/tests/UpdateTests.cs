@@ -91,6 +91,20 @@ public class UpdateTests : IDisposable
     }
 
     [Fact]
+    public void PackageThatRarCannotExtractIsKept()
+    {
+        // rar looks for it in the update folder, where it is not.
+        string package = Path.Combine(dir, "update.rar");
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "update.rar"), package);
+
+        RunUpdate(package);
+
+        Assert.False(File.Exists(Path.Combine(dir, "qiuguan.ini")));
+        Assert.True(File.Exists(package));
+        Assert.Single(Starts(1));
+    }
+
+    [Fact]
     public void WithoutUpdateFolderTheErrorIsLoggedAndNothingStarted()
     {
         RunUpdate("");
