@@ -33,7 +33,7 @@ namespace ReportClientInterface
             string tablename = "";
             if (sql.Length > 0)
             {
-                int ind = sql.IndexOf("from");
+                int ind = Regex.Match(sql, "\\bfrom\\b").Index;
                 if (ind > 0)
                 {
                     int ind1 = sql.IndexOf(" ", ind + 6);
@@ -143,8 +143,8 @@ namespace ReportClientInterface
             {
                 return "";
             }
-            if (bytes.Length < len)
-                len = bytes.Length;
+            if (bytes.Length < start + len)
+                len = bytes.Length - start;
 
 
             for (int i = 0; i < len; i++)
@@ -170,7 +170,7 @@ namespace ReportClientInterface
             for (int i = 0; i < matchs.Count; i++)
             {
                 Match match = matchs[i];
-                if (NotNullString(match.ToString()).Equals(stringvalue.ToLower()))
+                if (NotNullString(match.ToString()).Equals(tablename))
                 {
                     return true;
                 }

@@ -112,7 +112,7 @@ namespace ReportClientInterface
                     val1 = "0";
                 }
                 double dvalue = ToDouble(val1);
-                dvalue += 0.5;
+                dvalue = Math.Round(dvalue, MidpointRounding.AwayFromZero);
                 val = ToInt(dvalue.ToString());
             }
             catch (Exception e)
@@ -556,7 +556,9 @@ namespace ReportClientInterface
             {
                 return false;
             }
-            if (StringUtil.NotNullString(rk.GetValue("Version")).Trim().Length == 0)
+            string version = StringUtil.NotNullString(rk.GetValue("Version")).Trim();
+            rk.Close();
+            if (version.Length == 0)
             {
                 return false;
             }
@@ -670,6 +672,10 @@ namespace ReportClientInterface
             {
                 wResp = null;
                 bexists = false;
+            }
+            finally
+            {
+                if (wResp != null) wResp.Close();
             }
             return bexists;
 
@@ -939,7 +945,8 @@ namespace ReportClientInterface
                     if (mcollect.Count > 0)
                     {
                         Match regMatch = mcollect[0];
-                        val1 = regMatch.ToString();
+                        //范围如 10-20 取前面的数
+                        val1 = regMatch.ToString().Split('-')[0];
                     }
                 }
                 val = (int)Convert.ToDecimal(val1);

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Collections;
+using System.Text.RegularExpressions;
 namespace ReportClientInterface
 {
     public class WhereExpression
@@ -167,17 +168,22 @@ namespace ReportClientInterface
             if (mValue is string)
             {
                 string tempstr = mValue.ToString();
-                //值里面带单引号会导致语句执行错误
+                //值里面带单引号会导致语句执行错误，单引号双写
                 if (tempstr.IndexOf("'") > 0 || !mOperation.Equals(IN))
                 {
-                    tempstr = tempstr.Replace("'", " ");
+                    tempstr = tempstr.Replace("'", "''");
+                }
+                else if (tempstr.IndexOf("'") == 0)
+                {
+                    //IN 的值以单引号开头时是 'a','b' 形式的列表，每项里的单引号双写
+                    tempstr = "'" + string.Join("','", Array.ConvertAll(Regex.Split(tempstr.Trim('\''), "'\\s*,\\s*'"), item => item.Replace("'", "''"))) + "'";
                 }
                 val = " '" + tempstr + "' ";
             }
 
             //check 数值类型
-            if (mValue is int || mValue is Int16 || mValue is Int32 || mValue is decimal || 
-                mValue is Double || mValue is bool)
+            if (mValue is int || mValue is Int16 || mValue is Int32 || mValue is long || mValue is decimal || 
+                mValue is float || mValue is Double || mValue is bool)
             {
                 val = " " + mValue.ToString();
             }
@@ -213,11 +219,11 @@ namespace ReportClientInterface
             //check 字符类型
             if (mValue1 is string)
             {
-                val = " '" + mValue1.ToString().Replace("'", " ") + "' ";
+                val = " '" + mValue1.ToString().Replace("'", "''") + "' ";
             }
 
             //check 数值类型
-            if (mValue1 is int || mValue1 is Int16 || mValue1 is Int32 || mValue1 is decimal || mValue1 is Double  )
+            if (mValue1 is int || mValue1 is Int16 || mValue1 is Int32 || mValue1 is long || mValue1 is decimal || mValue1 is float || mValue1 is Double  )
             {
                 val = " " + mValue1.ToString();
             }
@@ -295,7 +301,7 @@ namespace ReportClientInterface
         public void NOT(WhereExpression otherexp)
         {
             nextExp = otherexp;
-            LogicOperation = " not ";
+            LogicOperation = " and not ";
         }
     }
 }

@@ -35,7 +35,17 @@ namespace ReportClientInterface
                     {
                         fs.Close();
                         string f = Path.GetFileNameWithoutExtension(logFilename) + System.DateTime.Now.ToString("yyyyMMdd");
-                        File.Move(logFilename, Path.GetDirectoryName(logFilename) + "\\" + f + ".txt");
+                        string archive = Path.GetDirectoryName(logFilename) + "\\" + f + ".txt";
+                        if (File.Exists(archive))
+                        {
+                            //当天已换过文件时接在后面
+                            File.AppendAllText(archive, File.ReadAllText(logFilename));
+                            File.Delete(logFilename);
+                        }
+                        else
+                        {
+                            File.Move(logFilename, archive);
+                        }
                     }
                 }
             }

@@ -36,9 +36,11 @@ public class SqlTests
         DateTime date = new DateTime(2020, 1, 2, 3, 4, 5);
         Assert.Equal("d =  '2020-01-02 03:04:05' ", new WhereExpression("sqlserver", "d", "E", date).BuildSql());
         Assert.Equal("n =  1.5", new WhereExpression("access", "n", "E", 1.5).BuildSql());
-        Assert.Equal("s =  'O Brien' ", new WhereExpression("access", "s", "E", "O'Brien").BuildSql());
+        Assert.Equal("n =  5", new WhereExpression("access", "n", "E", 5L).BuildSql());
+        Assert.Equal("s =  'O''Brien' ", new WhereExpression("access", "s", "E", "O'Brien").BuildSql());
         Assert.Equal("s  in  ('a','b') ", new WhereExpression("access", "s", "IN", "'a','b'").BuildSql());
-        Assert.Equal("s  in  (a b) ", new WhereExpression("access", "s", "IN", "a'b").BuildSql());
+        Assert.Equal("s  in  ('O''Brien','b') ", new WhereExpression("access", "s", "IN", "'O'Brien', 'b'").BuildSql());
+        Assert.Equal("s  in  (a''b) ", new WhereExpression("access", "s", "IN", "a'b").BuildSql());
         Assert.Equal("d  between   '2020-01-02 03:04:05'  and  'x' ", new WhereExpression("sqlserver", "d", "BETWEEN", date, "x").BuildSql());
         Assert.Equal("", new WhereExpression("access", "d", "BETWEEN", date).BuildSql());
     }
@@ -52,7 +54,7 @@ public class SqlTests
         b.OR(new WhereExpression("access", "c", "N", null));
         Assert.Equal("a =  1 and  ( b >  2 or  ( c  is null   )  ) ", a.BuildSql());
         a.NOT(new WhereExpression("access", "c", "NE", 3));
-        Assert.Equal("a =  1 not  ( c <>  3 ) ", a.BuildSql());
+        Assert.Equal("a =  1 and not  ( c <>  3 ) ", a.BuildSql());
         b.OR(new WhereExpression("oracle", "c", "E", 3));
         Assert.Equal("b >  2", b.BuildSql());
     }

@@ -16,6 +16,7 @@ public class StringUtilTests
         // Byte counts follow Encoding.Default, UTF-8 here.
         Assert.Equal(5, StringUtil.Length("ab中"));
         Assert.Equal("bcd", StringUtil.SubString("abcdef", 1, 3));
+        Assert.Equal("ef", StringUtil.SubString("abcdef", 4, 5));
         Assert.True(StringUtil.IsMatch("\\d+", "123"));
         Assert.False(StringUtil.IsMatch("\\d+", "12a"));
         Assert.True(StringUtil.isNumber("12.5"));

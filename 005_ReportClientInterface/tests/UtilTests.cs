@@ -27,6 +27,7 @@ public class UtilTests
         Assert.Equal(3, Util.ToInt("3.9"));
         Assert.Equal(3, Util.ToIntSisheWuru("2.5"));
         Assert.Equal(2, Util.ToIntSisheWuru("2.4"));
+        Assert.Equal(-3, Util.ToIntSisheWuru("-2.7"));
         Assert.True(Util.ToBool("True"));
         Assert.False(Util.ToBool("yes"));
         Assert.Equal(new DateTime(2012, 5, 6, 7, 8, 9), Util.ToDateTime("2012-05-06 07:08:09"));
@@ -136,6 +137,7 @@ public class UtilTests
         Assert.Equal("00FF10", Util.Bytes2HexString(new byte[] { 0, 255, 16 }));
         Assert.Equal("AB", Util.HexString2String("41004200"));
         Assert.Equal(12, Util.StringToInt("abc12.7def"));
+        Assert.Equal(10, Util.StringToInt("10-20"));
         Assert.Equal("abcdef", Util.GetNotNumString("abc12def"));
         Assert.True(Util.IsWordOrNum("ab12"));
         Assert.False(Util.IsWordOrNum("a b"));
@@ -173,8 +175,15 @@ public class UtilTests
         HttpListener server = new HttpListener();
         server.Prefixes.Add(url);
         server.Start();
-        server.BeginGetContext(result => server.EndGetContext(result).Response.Close(), null);
-        Assert.True(Util.UrlIsOnline(url));
+        AsyncCallback answer = null;
+        answer = result =>
+        {
+            server.EndGetContext(result).Response.Close();
+            server.BeginGetContext(answer, null);
+        };
+        server.BeginGetContext(answer, null);
+        // Each check gives its connection back, so more checks than the connection limit all pass.
+        for (int i = 0; i <= ServicePointManager.DefaultConnectionLimit; i++) Assert.True(Util.UrlIsOnline(url));
         server.Close();
         Assert.False(Util.UrlIsOnline(url));
 

@@ -28,8 +28,8 @@ namespace update
 
         /// <summary>
         /// Rolls the log over once it passes 2,000,000 bytes by renaming it to foxlog plus a
-        /// yyyyMMdd date in the same folder. Any failure, such as that name already existing, is
-        /// swallowed and logging continues in the same file.
+        /// yyyyMMdd date in the same folder, or by appending it to that file if the log already rolled
+        /// over that day. Any failure is swallowed and logging continues in the same file.
         /// </summary>
         public static void NewFile()
         {
@@ -45,7 +45,16 @@ namespace update
                         // Closed before the move, because File.Move fails while a handle is open.
                         fs.Close();
                         string newfilename = Path.GetFileNameWithoutExtension(logFilename) + DateTime.Now.ToString("yyyyMMdd");
-                        File.Move(logFilename, Path.GetDirectoryName(logFilename) + "\\" + newfilename + ".txt");
+                        string archive = Path.GetDirectoryName(logFilename) + "\\" + newfilename + ".txt";
+                        if (File.Exists(archive))
+                        {
+                            File.AppendAllText(archive, File.ReadAllText(logFilename));
+                            File.Delete(logFilename);
+                        }
+                        else
+                        {
+                            File.Move(logFilename, archive);
+                        }
                     }
                 }
             }
