@@ -31,7 +31,12 @@
 
                 Do
                     Dim recData() As Byte
-                    recData = udpListenServer.Receive(ipep)
+                    Try
+                        recData = udpListenServer.Receive(ipep)
+                    Catch ex As Net.Sockets.SocketException
+                        ' A reset reported for an earlier send fails only this wait.
+                        Continue Do
+                    End Try
 
                     bCount = recData.Length
                     If bCount = 34 Then
@@ -256,7 +261,7 @@
     Sub New()
 
         Try
-            UDPQueue = New Queue
+            UDPQueue = Queue.Synchronized(New Queue)
             UDPListenThread = New Threading.Thread(AddressOf UDPListenProc)
             ' As a background thread, a listener blocked in Receive does not keep the process
             ' alive.
@@ -274,7 +279,7 @@ End Class
 ''' getdata.
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(False)> Friend Class WGUDPComm_Watch
-    Private udpListenServer As New Net.Sockets.UdpClient
+    Private udpListenServer As Net.Sockets.UdpClient
     Public bUDPListenStop As Boolean = False
     Private UDPListenThread As Threading.Thread
     Public UDPQueue As Queue
@@ -308,7 +313,12 @@ End Class
                     ' Receive blocks and replaces ipep with the sender's address. bUDPListenStop
                     ' is only seen after the next datagram, and stopWatch closes the socket to end
                     ' the wait.
-                    recData = udpListenServer.Receive(ipep)
+                    Try
+                        recData = udpListenServer.Receive(ipep)
+                    Catch ex As Net.Sockets.SocketException
+                        ' A reset reported for an earlier send fails only this wait.
+                        Continue Do
+                    End Try
 
                     bCount = recData.Length
                     ' A 38-byte datagram is accepted, but only its first 34 bytes are checked and
@@ -398,7 +408,7 @@ End Class
         Try
             UDPListenPort = ipPort
 
-            UDPQueue = New Queue
+            UDPQueue = Queue.Synchronized(New Queue)
             UDPListenThread = New Threading.Thread(AddressOf UDPListenProc)
             UDPListenThread.IsBackground = True
             UDPListenThread.Start()

@@ -86,7 +86,7 @@ Imports System.Xml
         Dim retVal As Long = 0
         Try
             Dim tmpStrVal As String = strVal.PadRight(8, "0")
-            retVal = CInt("&H" + Mid(tmpStrVal, 7, 2) + Mid(tmpStrVal, 5, 2) + Mid(tmpStrVal, 3, 2) + Mid(tmpStrVal, 1, 2))
+            retVal = CLng("&H" + Mid(tmpStrVal, 7, 2) + Mid(tmpStrVal, 5, 2) + Mid(tmpStrVal, 3, 2) + Mid(tmpStrVal, 1, 2))
         Catch ex As Exception
             Throw ex
         End Try
@@ -121,7 +121,7 @@ Imports System.Xml
     Public Shared Function lngToStr8(ByVal ival As Object) As String
         Dim tmpVal As String
         If Not (IsDBNull(ival)) AndAlso IsNumeric(ival) Then
-            tmpVal = Hex(ival And &HFFFFFFFF).PadLeft(8, "0")
+            tmpVal = Hex(ival And &HFFFFFFFFL).PadLeft(8, "0")
         Else
             tmpVal = Hex(0).PadLeft(8, "0")
         End If
@@ -254,7 +254,7 @@ Imports System.Xml
                 End If
             Else
                 If dateFormat = "" Then
-                    PrepareStr = "#" & str.Trim & "#"   'Acess
+                    PrepareStr = "#" & str.Trim.Replace("#", "") & "#"   'Acess
                 Else
                     PrepareStr = "#" & Format(CType(obj, Date), dateFormat) & "#"   'Acess
                 End If

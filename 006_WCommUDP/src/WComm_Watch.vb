@@ -15,6 +15,8 @@ Public Class WComm_Watch
 
     Public Function start(ByVal ipPort As Integer) As Long Implements IWCOMM_WATCH.start
 
+        ' A watch already running is stopped first, so its port is free again.
+        close()
         m_strErrDesc = ""
         m_lErrCode = WGCOMM_OK
 

@@ -80,6 +80,7 @@ Public Class ToolsTests
         Assert.Equal("NULL", WComm_Tools.PrepareStr(" "))
         Assert.Equal("'O''Brien'", WComm_Tools.PrepareStr(" O'Brien "))
         Assert.Equal("#2012-5-6#", WComm_Tools.PrepareStr("2012-5-6", True))
+        Assert.Equal("#2012-5-6#", WComm_Tools.PrepareStr("#2012-5-6#", True))
         Assert.Equal("#2012-05-06#", WComm_Tools.PrepareStr("2012-5-6", True, "yyyy-MM-dd"))
         WComm_Tools.isSqlServer = True
         Try
