@@ -823,6 +823,10 @@ namespace ReportClientInterface
                 {
                     foreach (DataRow dr in dt.Rows)
                     {
+                        if (dr.RowState.Equals(DataRowState.Deleted))
+                        {
+                            continue;
+                        }
                         dr["oid"] = 0;
                     }
                 }

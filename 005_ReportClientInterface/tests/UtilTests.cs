@@ -112,6 +112,8 @@ public class UtilTests
         DataRow copy = table.NewRow();
         Util.NullColumnCopy(table.Rows[0], copy, "Name");
         Assert.Equal("a", copy["Name"]);
+        Util.ReSetOID(data);
+        Assert.Equal(0, table.Rows[0]["OID"]);
     }
 
     [Fact]
