@@ -13,12 +13,10 @@ namespace JDCompPort {
         /// </summary>
         private void Init() {
             System.Runtime.InteropServices.ComTypes.IConnectionPoint pCP;
-            System.Guid g_IID_IJDComponentEvents = new System.Guid(new byte[] { (byte)0xef, (byte)
-                    0xc, (byte)0x4, (byte)0xb4, (byte)0x71, (byte)0xba, (byte)0x7c, (byte)0x42, (byte)0x97, 
-                (byte)0xfb, (byte)0x4c, (byte)0xda, (byte)0x33, (byte)0x6a, (byte)0x49, (byte)0x7d });
+            System.Guid g_IID_IJDComponentEvents = typeof(IJDComponentEvents).GUID;
             m_ConnectionPointContainer.FindConnectionPoint(ref g_IID_IJDComponentEvents, out pCP
                 );
-            m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint)pCP;
+            m_ConnectionPoint = pCP;
             m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
         public void add_OnRead(IJDComponentEvents_OnReadEventHandler pDelegate) {
