@@ -129,15 +129,13 @@ namespace ReportClientInterface
         /// <returns></returns>
         public static int Length(string str)
         {
-            string source = str;
-            byte[] bytes = System.Text.Encoding.Default.GetBytes(source);
+            byte[] bytes = System.Text.Encoding.Default.GetBytes(str);
             return bytes.Length;
         }
 
         public static string SubString(string str, long start, long len)
         {
-            string source = str;
-            byte[] bytes = System.Text.Encoding.Default.GetBytes(source);
+            byte[] bytes = System.Text.Encoding.Default.GetBytes(str);
             byte[] bytes1 = new byte[len];
             if (start < 0 && bytes.Length < len)
             {
@@ -162,15 +160,14 @@ namespace ReportClientInterface
         /// <returns></returns>
         public static bool IsMatch(string pat, string stringvalue)
         {
-            string tablename = NotNullString(stringvalue).Trim().ToLower();
+            string value = NotNullString(stringvalue).Trim().ToLower();
             pat = NotNullString(pat).Trim();
 
-            string tablereg = pat;
-            MatchCollection matchs = Regex.Matches(tablename, tablereg);
+            MatchCollection matchs = Regex.Matches(value, pat);
             for (int i = 0; i < matchs.Count; i++)
             {
                 Match match = matchs[i];
-                if (NotNullString(match.ToString()).Equals(tablename))
+                if (NotNullString(match.ToString()).Equals(value))
                 {
                     return true;
                 }

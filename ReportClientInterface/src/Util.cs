@@ -28,12 +28,11 @@ namespace ReportClientInterface
         public static byte[] objectToByte(object obj)
         {
             //创建格式化器，该格式化器根据二进制格式进行序列化和反序列化  
-            IFormatter f1 = new BinaryFormatter();
+            IFormatter formatter = new BinaryFormatter();
             //构造用于存储流的内存流
             MemoryStream stream = new MemoryStream();
             //按字节输出对象
-            f1.Serialize(stream,obj);
-            f1 = null;
+            formatter.Serialize(stream,obj);
             //将对象输出到无符号字节数组里
             return stream.ToArray();
         }
@@ -42,12 +41,12 @@ namespace ReportClientInterface
         public static object byteToObject(byte[] objdata)
         {
             //创建格式化器，该格式化器根据二进制格式进行序列化和反序列化  
-            IFormatter f1 = new BinaryFormatter();
+            IFormatter formatter = new BinaryFormatter();
             //构造用于存储流的内存流
             
             MemoryStream stream = new MemoryStream(objdata);
             //将输入流转换为对象
-            return f1.Deserialize(stream);
+            return formatter.Deserialize(stream);
         }
 
 
@@ -374,24 +373,18 @@ namespace ReportClientInterface
         public static String GetYear(DateTime dt)
         {
             
-            String val="";
-            val = dt.Year.ToString();
-            return val;
+            return dt.Year.ToString();
         }
 
         public static String GetMonth(DateTime dt)
         {
             
-            String val="";
-            val = dt.Month.ToString("00");
-            return val;
+            return dt.Month.ToString("00");
         }
         public static String GetDay(DateTime dt)
         {
             
-            String val="";
-            val=dt.Day.ToString("00");
-            return val;
+            return dt.Day.ToString("00");
         }
 
 
@@ -578,11 +571,11 @@ namespace ReportClientInterface
             {
                 File.Delete(physicalpath);
             }
-            FileStream TempNumFileStream = new FileStream(physicalpath, FileMode.Create, FileAccess.Write);
-            StreamWriter TempNumFileStreanWrite = new StreamWriter(TempNumFileStream, System.Text.Encoding.GetEncoding("gb2312"));
+            FileStream htmlFileStream = new FileStream(physicalpath, FileMode.Create, FileAccess.Write);
+            StreamWriter htmlWriter = new StreamWriter(htmlFileStream, System.Text.Encoding.GetEncoding("gb2312"));
             try
             {
-                TempNumFileStreanWrite.Write(filecontent);
+                htmlWriter.Write(filecontent);
                 retval=1;
             }
             catch (Exception e)
@@ -592,21 +585,21 @@ namespace ReportClientInterface
             }
             finally
             {
-                TempNumFileStreanWrite.Flush();
-                TempNumFileStream.Flush();
-                TempNumFileStreanWrite.Close();
-                TempNumFileStream.Close();
+                htmlWriter.Flush();
+                htmlFileStream.Flush();
+                htmlWriter.Close();
+                htmlFileStream.Close();
             }
             return retval;
         }
         public static string ReadXmlFileUTF8(string FileName)
         {
             StreamReader objReader = null;
-            String m_SqlFileContext = "";
+            String fileContent = "";
             try
             {
                 objReader = new StreamReader(FileName,System.Text.Encoding.UTF8);
-                m_SqlFileContext = objReader.ReadToEnd();
+                fileContent = objReader.ReadToEnd();
 
             }
             catch (IOException ex)
@@ -617,7 +610,7 @@ namespace ReportClientInterface
             {
                 if (objReader != null) objReader.Close();
             }
-            return m_SqlFileContext;
+            return fileContent;
         }
 
                 /// <summary>
@@ -627,11 +620,10 @@ namespace ReportClientInterface
         /// <param name="xmlMessage"></param>
         public static void WriteXmlFileUTF8(string physicalpath, string xmlMessage)
         {
-            String fileName = physicalpath;
             FileStream myFileStream = null;
             try
             {
-                myFileStream = new FileStream(fileName, FileMode.Create, FileAccess.Write, FileShare.None);
+                myFileStream = new FileStream(physicalpath, FileMode.Create, FileAccess.Write, FileShare.None);
                 Byte[] bytesData = System.Text.Encoding.UTF8.GetBytes(xmlMessage);
                 myFileStream.Write(bytesData, 0, bytesData.Length);
                 myFileStream.Close();
@@ -718,7 +710,6 @@ namespace ReportClientInterface
 
         public static String HexString2String(String src)
         {
-            String temp = "";
             String tempStr1 = "";
             int lenL = src.Length / 2;
             byte[] tempBytes = new byte[lenL];
@@ -734,9 +725,7 @@ namespace ReportClientInterface
                 }
             }
 
-            temp = System.Text.Encoding.Default.GetString(tempBytes).Replace("\0", "");
-
-            return temp;
+            return System.Text.Encoding.Default.GetString(tempBytes).Replace("\0", "");
         }
 
 
@@ -857,23 +846,23 @@ namespace ReportClientInterface
         /// <returns>最大数</returns>
         public static int GetColumnMaxID(DataTable dt, string columnName)
         {
-            int iOrder = 0;
+            int maxID = 0;
             if (dt != null && dt.Columns.Contains(columnName))
             {
-                foreach (DataRow dwID in dt.Rows)
+                foreach (DataRow dr in dt.Rows)
                 {
-                    if (dwID.RowState.Equals(DataRowState.Deleted))
+                    if (dr.RowState.Equals(DataRowState.Deleted))
                     {
                         continue;
                     }
-                    int iTempOrder = Util.ToInt(StringUtil.NotNullString(dwID[columnName]));
-                    if (iTempOrder > iOrder)
+                    int id = Util.ToInt(StringUtil.NotNullString(dr[columnName]));
+                    if (id > maxID)
                     {
-                        iOrder = iTempOrder;
+                        maxID = id;
                     }
                 }
             }
-            return iOrder;
+            return maxID;
         }
 
         public static int ToSecond(System.DateTime dt)
