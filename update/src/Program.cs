@@ -19,20 +19,20 @@ static class Program
             Application.EnableVisualStyles();
             Application.SetCompatibleTextRenderingDefault(false);
 
-            string unRarPath = "";
+            string rarPath = "";
             // The WinRAR install folder is tried first, then rar.exe beside the updater; if
             // neither exists the path stays empty and unRAR fails inside its own catch.
             string winRarPath = "C:\\Program Files\\WinRAR\\rar.exe";
             if(File.Exists(winRarPath) == true)
             {
-                unRarPath = winRarPath;
+                rarPath = winRarPath;
             }
             else
             {
                 winRarPath = Application.StartupPath + "\\rar.exe";
                 if (File.Exists(winRarPath) == true)
                 {
-                    unRarPath = winRarPath;
+                    rarPath = winRarPath;
                 }
             }
 
@@ -53,13 +53,13 @@ static class Program
             if (args.Length == 1)
             {
                 //优先查找升级包
-                string rarfilename = args[0].ToString();
+                string rarfilename = args[0];
                 Log.Debug(" rarfilename =" + rarfilename);
                 if (File.Exists(rarfilename) == true)
                 {
                     string filename = Path.GetFileName(rarfilename);
                     string rarname = "update\\" + filename;
-                    if (unRAR(Application.StartupPath, rarname, unRarPath))
+                    if (unRAR(Application.StartupPath, rarname, rarPath))
                     {
                         File.Delete(rarfilename);
                     }
@@ -79,7 +79,7 @@ static class Program
                     {
                         string filename = Path.GetFileName(rarfilename);
                         rarfilename = "update\\" + filename;
-                        if (unRAR(Application.StartupPath, rarfilename, unRarPath))
+                        if (unRAR(Application.StartupPath, rarfilename, rarPath))
                         {
                             File.Delete(rars[0]);
                         }

@@ -19,22 +19,22 @@ namespace update
         /// </summary>
         private void Form1_Load(object sender, EventArgs e)
         {
-            string unRarPath = "";
+            string rarPath = "";
             string winRarPath = "C:\\Program Files\\WinRAR\\rar.exe";
             if (File.Exists(winRarPath) == true)
             {
-                unRarPath = winRarPath;
+                rarPath = winRarPath;
             }
             else
             {
                 winRarPath = Application.StartupPath + "\\rar.exe";
                 if (File.Exists(winRarPath) == true)
                 {
-                    unRarPath = winRarPath;
+                    rarPath = winRarPath;
                 }
             }
 
-            unRAR(Application.StartupPath, "", unRarPath);
+            unRAR(Application.StartupPath, "", rarPath);
 
    
         }
