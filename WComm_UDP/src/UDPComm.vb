@@ -17,13 +17,12 @@
             Dim bCount As Integer
             Dim ret As Long
             Dim vData(1) As Byte
-            Dim tickStart As Long = DateAndTime.Now.Ticks
             vData(0) = 13
             vData(1) = 13
             Try
-                Dim i As Integer, ccc As Long
+                Dim i As Integer, checksum As Long
                 Dim ipep As New Net.IPEndPoint(Net.IPAddress.Any, 0)
-                Dim broadcastEP As New Net.IPEndPoint(broadcastAddress(), 60000)
+                Dim broadcastEP As New Net.IPEndPoint(broadcastAddress(), COMM_UDP_PORT)
 
                 ' Sending from the unbound client gives it a local port, so Receive can run.
                 ' Replies to udp_get arrive here because it sends through the same client.
@@ -39,57 +38,57 @@
                     End Try
 
                     bCount = recData.Length
-                    If bCount = 34 Then
-                        Dim aa As String = ""
+                    If bCount = FRAME_SIZE Then
+                        Dim hexFrame As String = ""
                         For i = 0 To 33
                             ' Each byte becomes two uppercase hex digits, so a short frame gives
                             ' 68 characters and a large one 1048. udp_get relies on these lengths.
-                            aa = aa & Hex(recData(i)).ToString.PadLeft(2, "0"c)
+                            hexFrame = hexFrame & Hex(recData(i)).PadLeft(2, "0"c)
                         Next i
                         ' A short frame is 34 bytes that starts with 126 and ends with 13. Bytes
                         ' 31 (low) and 32 (high) hold the sum of bytes 1 to 30, which is at most
                         ' 30 * 255 = 7650.
-                        If recData(33) <> 13 Or recData(0) <> 126 Then
-                            ret = -14
+                        If recData(33) <> conFrameEnd Or recData(0) <> conFrameStart Then
+                            ret = WGCOMM_FRAMEINVALID
                         Else
-                            ccc = 0
+                            checksum = 0
                             For i = 1 To 30
-                                ccc = CInt(recData(i)) + ccc
+                                checksum = CInt(recData(i)) + checksum
                             Next i
-                            If ccc <> CInt(recData(32)) * 256 + CInt(recData(31)) Then
-                                ret = -14
+                            If checksum <> CInt(recData(32)) * 256 + CInt(recData(31)) Then
+                                ret = WGCOMM_FRAMEINVALID
                             Else
-                                UDPQueue.Enqueue(aa)
+                                UDPQueue.Enqueue(hexFrame)
                                 ' Once the backlog passes 4096 entries, every queued frame is
                                 ' dropped, not just the oldest.
                                 If UDPQueue.Count > 4096 Then
                                     UDPQueue.Clear()
                                 End If
-                                ret = 0
+                                ret = WGCOMM_OK
                             End If
                         End If
                     End If
 
                     If bCount > 0 AndAlso bCount Mod LARGEFRAME_SIZE = 0 Then
-                        Dim aa As String = ""
+                        Dim hexFrame As String = ""
                         For i = 0 To CInt(LARGEFRAME_SIZE - 1)
-                            aa = aa & Hex(recData(i)).ToString.PadLeft(2, "0"c)
+                            hexFrame = hexFrame & Hex(recData(i)).PadLeft(2, "0"c)
                         Next i
-                        ccc = 0
+                        checksum = 0
                         For i = 1 To CInt(LARGEFRAME_SIZE - 4)
-                            ccc = CInt(recData(i)) + ccc
+                            checksum = CInt(recData(i)) + checksum
                         Next i
                         ' The large-frame checksum is the sum of bytes 1 to 520 modulo 65536,
                         ' stored low byte at 521 and high byte at 522. Only the first 524 bytes of
                         ' the datagram are checked and encoded.
-                        If ccc Mod 65536 <> CInt(recData(CInt(LARGEFRAME_SIZE - 2))) * 256 + CInt(recData(CInt(LARGEFRAME_SIZE - 3))) Then
-                            ret = -14
+                        If checksum Mod 65536 <> CInt(recData(CInt(LARGEFRAME_SIZE - 2))) * 256 + CInt(recData(CInt(LARGEFRAME_SIZE - 3))) Then
+                            ret = WGCOMM_FRAMEINVALID
                         Else
-                            UDPQueue.Enqueue(aa)
+                            UDPQueue.Enqueue(hexFrame)
                             If UDPQueue.Count > 4096 Then
                                 UDPQueue.Clear()
                             End If
-                            ret = 0
+                            ret = WGCOMM_OK
                         End If
                     End If
 
@@ -107,12 +106,11 @@
 
     End Sub
 
-    Public Function udp_get(ByVal commandString As String, ByVal parWaitMs As Integer, ByVal tcpClientIndex As Integer, ByRef recString As String, ByVal ipAddr As String, Optional ByVal ipPort As Integer = 60000) As Long
+    Public Function udp_get(ByVal commandString As String, ByVal parWaitMs As Integer, ByVal tcpClientIndex As Integer, ByRef recString As String, ByVal ipAddr As String, Optional ByVal ipPort As Integer = COMM_UDP_PORT) As Long
         Dim ccount As Integer
         Dim ipep As Net.IPEndPoint
         Dim ret As Long
 
-        Dim CommandStringNew As String
         Dim sendBuf(33) As Byte
 
         With Me.udpListenServer
@@ -120,29 +118,27 @@
 
             Try
                 Dim ipAddrs() As Net.IPAddress
-                Dim aliases() As String
                 Dim ipHostEntry As Net.IPHostEntry
                 If ipAddr = "" OrElse ipAddr = "255.255.255.255" Then
                     ' Broadcast always goes to port 60000, whatever ipPort is.
-                    ipep = New Net.IPEndPoint(broadcastAddress(), 60000)
+                    ipep = New Net.IPEndPoint(broadcastAddress(), COMM_UDP_PORT)
                 Else
-                    Dim isFIP As Boolean = True
+                    Dim isNumericAddress As Boolean = True
                     ' Only a string of digits and dots is parsed as an address. Anything else is
                     ' resolved through DNS, and the first address is used.
                     For ccount = 0 To ipAddr.Length - 1
-                        Dim sub_IPADD As String = ipAddr.Substring(ccount, 1)
-                        If (Not (IsNumeric(sub_IPADD) Or sub_IPADD = ".")) Then
-                            isFIP = False
+                        Dim ipChar As String = ipAddr.Substring(ccount, 1)
+                        If (Not (IsNumeric(ipChar) Or ipChar = ".")) Then
+                            isNumericAddress = False
                             Exit For
                         End If
                     Next
 
-                    If isFIP Then
+                    If isNumericAddress Then
                         ipep = New Net.IPEndPoint(Net.IPAddress.Parse(ipAddr), ipPort)
                     Else
                         ipHostEntry = Net.Dns.GetHostByName(ipAddr)
                         ipAddrs = ipHostEntry.AddressList
-                        aliases = ipHostEntry.Aliases
                         If ipAddrs.Length > 0 Then
                             ipep = New Net.IPEndPoint(ipAddrs(0), ipPort)
                         Else
@@ -150,8 +146,6 @@
                         End If
                     End If
                 End If
-
-                CommandStringNew = commandString
 
                 ' Older frames are drained before sending, so an earlier answer is not taken as
                 ' the reply to this command.
@@ -162,16 +156,16 @@
                 UDPQueue.Clear()
 
                 '2007-10-07 增加对长帧的支持，只要命令帧的长度为1048字符，即为长帧
-                If CommandStringNew.Length = 1048 Then
+                If commandString.Length = 1048 Then
                     ReDim sendBuf(523)
                     For ccount = 0 To CInt(LARGEFRAME_SIZE - 1)
                         ' A hex pair that does not parse becomes 0, and a command string shorter
                         ' than the frame leaves the remaining bytes at 0.
-                        sendBuf(ccount) = IIf(IsNumeric("&H" & Mid(CommandStringNew, 1 + 2 * ccount, 2)), Val("&H" & Mid(CommandStringNew, 1 + 2 * ccount, 2)), 0)
+                        sendBuf(ccount) = IIf(IsNumeric("&H" & Mid(commandString, 1 + 2 * ccount, 2)), Val("&H" & Mid(commandString, 1 + 2 * ccount, 2)), 0)
                     Next
                 Else  '短帧
                     For ccount = 0 To 33
-                        sendBuf(ccount) = IIf(IsNumeric("&H" & Mid(CommandStringNew, 1 + 2 * ccount, 2)), Val("&H" & Mid(CommandStringNew, 1 + 2 * ccount, 2)), 0)
+                        sendBuf(ccount) = IIf(IsNumeric("&H" & Mid(commandString, 1 + 2 * ccount, 2)), Val("&H" & Mid(commandString, 1 + 2 * ccount, 2)), 0)
                     Next
                 End If
 
@@ -180,9 +174,9 @@
 
                 ' When isWaitBack is false, the command string is handed back as recString with 0,
                 ' without waiting.
-                If Not isWaitBack(CommandStringNew) Then
+                If Not isWaitBack(commandString) Then
                     recString = commandString
-                    Return 0
+                    Return WGCOMM_OK
                 End If
 
                 Dim lTimeout As Long
@@ -199,9 +193,8 @@
                 If loopWaitMs < 0 Then loopWaitMs = 40  'if loop wait is  not spefified ,then loopwaitms=40
                 Dim tickStart As Long
                 Dim returnVal As String
-                Dim tickNow As Long
                 Dim tickWait As Long
-                Dim ii As Long
+                Dim passes As Long
 
                 '最大程序等待时间至少为500ms
                 If ipAddr = "" Then
@@ -211,10 +204,9 @@
                 End If
                 tickStart = DateTime.Now.Ticks
                 lTimeout = tickStart + tickWait
-                ii = 0
+                passes = 0
                 recString = ""
                 Do While (DateTime.Now.Ticks < lTimeout)
-                    tickNow = DateAndTime.Now.Ticks
                     If UDPQueue.Count > 0 Then
                         returnVal = CStr(UDPQueue.Dequeue())
 
@@ -223,22 +215,22 @@
                             ' Characters 3 to 6 are frame bytes 1 and 2. A reply matches when
                             ' these equal the command's, and a command with FFFF there accepts any
                             ' short reply.
-                            If UCase(Mid(CommandStringNew, 3, 4)) = "FFFF" OrElse UCase(Mid(CommandStringNew, 3, 4)) = UCase(Mid(recString, 3, 4)) Then
-                                Return 0
+                            If UCase(Mid(commandString, 3, 4)) = "FFFF" OrElse UCase(Mid(commandString, 3, 4)) = UCase(Mid(recString, 3, 4)) Then
+                                Return WGCOMM_OK
                             End If
                         ElseIf (returnVal.Length Mod (LARGEFRAME_SIZE * 2) = 0) Then
                             recString &= returnVal
                             'this should be the last package of a longdata message
-                            Return 0
+                            Return WGCOMM_OK
                         End If
                     Else
 
                         System.Threading.Thread.Sleep(30)
 
                     End If
-                    ii += 1
+                    passes += 1
                     ' Ends the wait after 10000 passes even if lTimeout has not been reached.
-                    If ii > 10000 Then
+                    If passes > 10000 Then
                         Exit Do
                     End If
                     ' tmax keeps the longest wait seen.
@@ -293,14 +285,13 @@ End Class
             Dim bCount As Integer
             Dim ret As Long
             Dim vData(1) As Byte
-            Dim tickStart As Long = DateAndTime.Now.Ticks
             vData(0) = 13
             vData(1) = 13
             Try
-                Dim i As Integer, ccc As Long
+                Dim i As Integer, checksum As Long
 
                 Dim ipep As New Net.IPEndPoint(Net.IPAddress.Parse("127.0.0.1"), UDPListenPort)
-                Dim broadcastEP As New Net.IPEndPoint(broadcastAddress(), 60000)
+                Dim broadcastEP As New Net.IPEndPoint(broadcastAddress(), COMM_UDP_PORT)
 
                 ' Binding to UDPListenPort here means the broadcast below is also sent from that
                 ' port.
@@ -323,47 +314,47 @@ End Class
                     bCount = recData.Length
                     ' A 38-byte datagram is accepted, but only its first 34 bytes are checked and
                     ' queued.
-                    If bCount = 34 OrElse bCount = 38 Then
-                        Dim aa As String = ""
+                    If bCount = FRAME_SIZE OrElse bCount = 38 Then
+                        Dim hexFrame As String = ""
                         For i = 0 To 33
-                            aa = aa & Hex(recData(i)).ToString.PadLeft(2, "0"c)
+                            hexFrame = hexFrame & Hex(recData(i)).PadLeft(2, "0"c)
                         Next i
-                        If recData(33) <> 13 Or recData(0) <> 126 Then
-                            ret = -14
+                        If recData(33) <> conFrameEnd Or recData(0) <> conFrameStart Then
+                            ret = WGCOMM_FRAMEINVALID
                         Else
-                            ccc = 0
+                            checksum = 0
                             For i = 1 To 30
-                                ccc = CInt(recData(i)) + ccc
+                                checksum = CInt(recData(i)) + checksum
                             Next i
-                            If ccc <> CInt(recData(32)) * 256 + CInt(recData(31)) Then
-                                ret = -14
+                            If checksum <> CInt(recData(32)) * 256 + CInt(recData(31)) Then
+                                ret = WGCOMM_FRAMEINVALID
                             Else
-                                UDPQueue.Enqueue(aa)
+                                UDPQueue.Enqueue(hexFrame)
                                 If UDPQueue.Count > 4096 Then
                                     UDPQueue.Clear()
                                 End If
-                                ret = 0
+                                ret = WGCOMM_OK
                             End If
                         End If
                     End If
 
                     If bCount > 0 AndAlso bCount Mod LARGEFRAME_SIZE = 0 Then
-                        Dim aa As String = ""
+                        Dim hexFrame As String = ""
                         For i = 0 To CInt(LARGEFRAME_SIZE - 1)
-                            aa = aa & Hex(recData(i)).ToString.PadLeft(2, "0"c)
+                            hexFrame = hexFrame & Hex(recData(i)).PadLeft(2, "0"c)
                         Next i
-                        ccc = 0
+                        checksum = 0
                         For i = 1 To CInt(LARGEFRAME_SIZE - 4)
-                            ccc = CInt(recData(i)) + ccc
+                            checksum = CInt(recData(i)) + checksum
                         Next i
-                        If ccc Mod 65536 <> CInt(recData(CInt(LARGEFRAME_SIZE - 2))) * 256 + CInt(recData(CInt(LARGEFRAME_SIZE - 3))) Then
-                            ret = -14
+                        If checksum Mod 65536 <> CInt(recData(CInt(LARGEFRAME_SIZE - 2))) * 256 + CInt(recData(CInt(LARGEFRAME_SIZE - 3))) Then
+                            ret = WGCOMM_FRAMEINVALID
                         Else
-                            UDPQueue.Enqueue(aa)
+                            UDPQueue.Enqueue(hexFrame)
                             If UDPQueue.Count > 4096 Then
                                 UDPQueue.Clear()
                             End If
-                            ret = 0
+                            ret = WGCOMM_OK
                         End If
                     End If
 
@@ -391,7 +382,7 @@ End Class
     Public Function getdata(ByRef recString As String) As Long
         If UDPQueue.Count > 0 Then
             recString = UDPQueue.Dequeue
-            Return 0
+            Return WGCOMM_OK
         Else
             recString = ""
             ' -3 means nothing was queued.

@@ -110,7 +110,7 @@ Imports System.Xml
         Dim retStr As String = ""
         Dim tmpVal As String = ""
         Try
-            tmpVal = Hex(num).ToString.PadLeft(16, "0")
+            tmpVal = Hex(num).PadLeft(16, "0")
             For i = 0 To bytLength - 1
                 retStr += Mid(tmpVal, 16 - (i * 2 + 1), 2)
             Next
@@ -319,20 +319,20 @@ Imports System.Xml
             tsDateStr = Trim(Str(curMonth + curYear)) + "-"
             curMonth = (YMDH Mod 2) * 8 + Int(YMDL / 32)
             tsDateStr = tsDateStr + Trim(Str(curMonth)) + "-"
-            curMonth = YMDL Mod 32
-            tsDateStr = tsDateStr + Trim(Str(curMonth)) + " "
+            curDate = YMDL Mod 32
+            tsDateStr = tsDateStr + Trim(Str(curDate)) + " "
 
             curHour = Int(HMSH / 8)
             tsDateStr = tsDateStr + Trim(Str(curHour)) + ":"
 
-            curHour = (HMSH Mod 8) * 8 + Int(HMSL / 32)
-            tsDateStr = tsDateStr + Trim(Str(curHour)) + ":"
+            curMin = (HMSH Mod 8) * 8 + Int(HMSL / 32)
+            tsDateStr = tsDateStr + Trim(Str(curMin)) + ":"
 
-            curMin = (HMSL Mod 32) * 2
+            curSec = (HMSL Mod 32) * 2
             If YMDH > 128 Then
-                curMin = curMin + 1
+                curSec = curSec + 1
             End If
-            tsDateStr = tsDateStr + Trim(Str(curMin))
+            tsDateStr = tsDateStr + Trim(Str(curSec))
             If Not (IsDate(tsDateStr)) Then tsDateStr = "2000-1-1 0:0:0"
         Catch ex As Exception
             tsDateStr = "2000-1-1 0:0:0"
@@ -469,10 +469,10 @@ Imports System.Xml
             If valA <> "" Then
                 getValidIPPort = CInt(valA)
             Else
-                getValidIPPort = 60000
+                getValidIPPort = COMM_UDP_PORT
             End If
         Catch ex As Exception
-            getValidIPPort = 60000
+            getValidIPPort = COMM_UDP_PORT
         End Try
     End Function
 End Class

@@ -22,7 +22,6 @@ Public Class WComm_Watch
 
         Try
 
-            wgudp = Nothing
             wgudp = New WGUDPComm_Watch(ipPort)
 
         Catch ex As Exception
@@ -65,7 +64,7 @@ Public Class WComm_Watch
     End Function
 
     Public Function getdata() As String Implements IWCOMM_WATCH.getdata
-        Dim ss As String = ""
+        Dim recString As String = ""
 
         m_strErrDesc = ""
         m_lErrCode = WGCOMM_OK
@@ -74,14 +73,14 @@ Public Class WComm_Watch
 
             ' Throws if start was never called, if start failed, or after close; the caller
             ' then gets WGCOMM_FAIL and an empty string.
-            m_lErrCode = wgudp.getdata(ss)
+            m_lErrCode = wgudp.getdata(recString)
 
         Catch ex As Exception
             m_strErrDesc = ex.ToString
             m_lErrCode = WGCOMM_FAIL
         End Try
 
-        Return ss
+        Return recString
 
     End Function
 
@@ -110,12 +109,6 @@ Public Class WComm_Watch
     End Sub
 
     Public Sub New()
-        Try
-
-        Catch ex As Exception
-
-        End Try
-
     End Sub
 
 End Class
